@@ -9,45 +9,13 @@ Partial Public Class frm_Main
     ''' </summary>
     Sub cmdRender_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Render.Click
 
-        Dim z As Zones
-
         ' This parse only checks the text, and the result kept comes from the second parse below.
         ' If it fails, the previous TTAMdata_Result stays and is still listed and drawn below.
         If Load_Data(SelectedCase.Options, txt_Input.Lines, True, SelectedCase.Options.Analysis.Iteration).LoadedOK1 Then
 
             TTAMdata_Result = Load_Data(SelectedCase.Options, txt_Input.Lines, True, SelectedCase.Options.Analysis.Iteration)
 
-            'Set all areas 
-            For Each z In TTAMdata_Result.AllZones
-                ' Each later loop starts only once this one has finished for every zone, so a
-                ' zone's setup can see every zone's area and HRR. Keep the three loops in this
-                ' order.
-                z.z_InitializeArea(TTAMdata_Result.AllAreas)
-                z.z_InitializeHRR(TTAMdata_Result.AllHRRs, TTAMdata_Result)
-            Next
-
-            'Set all zone-mesh
-            For Each z In TTAMdata_Result.AllZones
-                ' The outside zone gets no mesh but still gets vents, exits and cells below.
-                If z.isOutside = False Then
-                    'First set mesh
-                    z.z_InitiliseZoneMesh(TTAMdata_Result.AllAreas, TTAMdata_Result.AllZones)
-                End If
-            Next
-
-            'Set all vents
-            For Each z In TTAMdata_Result.AllZones
-
-                'Set all vents
-                z.z_InitializeVents(TTAMdata_Result.AllVents, TTAMdata_Result.AllZones, TTAMdata_Result)
-
-                'Set all exits
-                z.z_InitializeExits(TTAMdata_Result.AllExits, TTAMdata_Result.AllZones, TTAMdata_Result.AllAreas, True, TTAMdata_Result)
-
-                'Set all cells
-                z.z_InitializeCells(True, TTAMdata_Result) 'Note: This has to come after area is set so we can calculate avalible areas.
-
-            Next
+            InitializeZones()
 
             ' Unchecking raises chkGraph_CheckedChanged, which shows the 3D panel again if the
             ' graph was on.
