@@ -149,7 +149,7 @@ Public Module TTAMLoad
     Private Function Num(ByVal Keys As Dictionary(Of String, String), ByVal Default_ As Single, ByRef Fault As String, ByVal ParamArray Names() As String) As Single
         Dim s As String = Value(Keys, Nothing, Names)
         If s Is Nothing Then Return Default_
-        If Not Single.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, Num) And Fault = "" Then Fault = "'" & s & "' is not a number"
+        If Not Single.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, Num) And Fault = "" Then Fault = "'" & s & "' is not a number for " & Names(0)
     End Function
     ''' <summary>
     ''' ORIGIN as "x y z" in metres.

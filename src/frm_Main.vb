@@ -163,7 +163,7 @@ Partial Public Class frm_Main
     ''' <summary>
     ''' Moves the time bar by Speed and draws that frame, stopping at either end.
     ''' </summary>
-    Private Sub PlayTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Sub PlayTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim Frame As Integer = Math.Max(0, Math.Min(trk_Time.Maximum, trk_Time.Value + Speed))
         If Frame = 0 Or Frame = trk_Time.Maximum Then PlayMovie(False)
         trk_Time.Value = Frame

@@ -140,6 +140,14 @@ Public Class TSEATests
     End Sub
 
     <Fact>
+    Public Sub AnalysisOptionsKeepTheOldValueForABadAnswer()
+        Assert.Equal(0.5F, frm_Main.NewValue("0.5", 1, 0))
+        Assert.Equal(1.0F, frm_Main.NewValue("x", 1, 0))
+        Assert.Equal(1.0F, frm_Main.NewValue("0", 1, 0))
+        Assert.Equal(1.0F, frm_Main.NewValue("", 1, 0))
+    End Sub
+
+    <Fact>
     Public Sub MovieRecordsEveryStepAndStopsAtTheEnd()
         Using f As New frm_Main
             f.txt_Input.Text = String.Join(vbLf, Example)
@@ -152,6 +160,14 @@ Public Class TSEATests
             f.RecordMovie(Folder)
             Assert.Equal(Steps, Directory.GetFiles(Folder, "frame_*.png").Length)
             Assert.True(File.Exists(Path.Combine(Folder, "frame_" & (Steps - 1).ToString("0000") & ".png")))
+            f.Show()
+            f.trk_Time.Value = Steps - 3
+            f.cmd_PlayPause.PerformClick()
+            f.PlayTimer_Tick(Nothing, EventArgs.Empty)
+            Assert.Equal("Pause", f.cmd_PlayPause.Text)
+            f.PlayTimer_Tick(Nothing, EventArgs.Empty)
+            Assert.Equal(Steps - 1, f.trk_Time.Value)
+            Assert.Equal("Play", f.cmd_PlayPause.Text)
         End Using
     End Sub
 End Class
