@@ -20,7 +20,7 @@ Partial Public Class frm_Main
         DirectX_ = New DirectXClass(pic_DirectX, trk_Time)
         AddHandler PlayTimer.Tick, AddressOf PlayTimer_Tick
         Speed = 1
-        ExampleFolder = System.IO.Path.Combine(Application.StartupPath, "Examples")
+        ExampleFolder = Path.Combine(Application.StartupPath, "Examples")
         cmb_Input.Items.AddRange(New Object() {"<TYPE=ZONE,NAME=Zone1,L=10,W=6,H=3,O=0 0 0,P=10,PRE=30>", "<TYPE=AREA,NAME=Area1,L=2,W=1,O=3 2 0>", _
             "<TYPE=EXIT,NAME=Exit1,W=1,O=0 3 0,A=1>", "<TYPE=VENT,NAME=Vent1,W=1,H=1,O=5 6 1.5>", "<TYPE=HRR,NAME=Fire1,Q=1000,ALPHA=0.047,O=5 3 0>"})
 

@@ -6,8 +6,6 @@ Imports System.math
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.DirectDraw
 Imports Microsoft.DirectX.Direct3D
-Imports System.IO
-Imports System.Runtime.Serialization.Formatters.Binary
 
 #Const Debug_ = 1
 
@@ -56,7 +54,7 @@ Partial Public Class frm_Main
         Dim dlg As New OpenFileDialog With {.Filter = "Results (*.res)|*.res"}
         If dlg.ShowDialog() = DialogResult.OK Then
             Using fs As FileStream = File.OpenRead(dlg.FileName)
-                TTAMdata_Result = New BinaryFormatter().Deserialize(fs)
+                TTAMdata_Result = New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(fs)
             End Using
             DirectX_.OnResetDevice(DirectX_.device, e)
         End If
