@@ -114,6 +114,21 @@ Public Class TSEATests
     End Sub
 
     <Fact>
+    Public Sub ResultsTableAndExitInfoShowTheRun()
+        Using f As New frm_Main
+            f.Show()
+            Run(Example)
+            f.chk_Graph.Checked = True
+            f.cmb_ChartZones.SelectedItem = "Office"
+            f.cmd_ShowTab.PerformClick()
+            Assert.Equal(Zone(TTAMdata_Result, "Office").PopulationResults.Count, f.dataViewResults.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+            Assert.Equal(6, f.dataViewResults.Rows(0).Cells(1).Value)
+            f.chk_ViewExitInfo.Checked = True
+            Assert.Equal("Door: 1 m, available (Hall, Office)" & vbLf & "Main exit: 2 m, available (Hall, Outside)" & vbLf, f.Label1.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SavedResultsLoadBackEqual()
         Dim Result As TTAMAnalysis = Run(Example)
         Dim Copy As TTAMAnalysis
