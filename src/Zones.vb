@@ -40,7 +40,13 @@ Public Class Zones
         If isOutside Or PZ < Z Or PZ >= Z + Height Then Return False
         Dim InX As Boolean = PX >= X - 0.01 And PX <= X + Length + 0.01
         Dim InY As Boolean = PY >= Y - 0.01 And PY <= Y + Width + 0.01
-        Return InY And (Math.Abs(PX - X) <= 0.01 Or Math.Abs(PX - X - Length) <= 0.01) Or InX And (Math.Abs(PY - Y) <= 0.01 Or Math.Abs(PY - Y - Width) <= 0.01)
+        Return InY And z_OnXWall(PX) Or InX And (Math.Abs(PY - Y) <= 0.01 Or Math.Abs(PY - Y - Width) <= 0.01)
+    End Function
+    ''' <summary>
+    ''' Within 0.01 m of the line of the west or east wall, which run along y.
+    ''' </summary>
+    Public Function z_OnXWall(ByVal PX As Single) As Boolean
+        Return Math.Abs(PX - X) <= 0.01 Or Math.Abs(PX - X - Length) <= 0.01
     End Function
     ''' <summary>
     ''' Inside zones take what lies on their walls; the outside takes what lies on exactly one zone.
@@ -96,7 +102,8 @@ Public Class Zones
         Dim Grid(UBound(Cells, 1), UBound(Cells, 2)) As ExitCell
         Dim Door As New List(Of ExitCell)
         Dim Nearest As ExitCell = Nothing
-        Dim Vertical As Boolean = Math.Abs(ex.X - X) <= 0.01 Or Math.Abs(ex.X - X - Length) <= 0.01
+        Dim NearestAlong As Single = Single.MaxValue
+        Dim Vertical As Boolean = z_OnXWall(ex.X)
         For i As Integer = 0 To UBound(Cells, 1)
             For j As Integer = 0 To UBound(Cells, 2)
                 Dim c As ZoneCell = Cells(i, j)
@@ -107,7 +114,10 @@ Public Class Zones
                 Dim Along As Single = If(Vertical, Math.Abs(c.Y - ex.Y), Math.Abs(c.X - ex.X))
                 If Across < CellSize And Not c.IsWall Then
                     If Along <= ex.Width / 2 Then Door.Add(Grid(i, j))
-                    If Nearest Is Nothing OrElse Along < If(Vertical, Math.Abs(Nearest.Y - ex.Y), Math.Abs(Nearest.X - ex.X)) Then Nearest = Grid(i, j)
+                    If Along < NearestAlong Then
+                        Nearest = Grid(i, j)
+                        NearestAlong = Along
+                    End If
                 End If
             Next
         Next

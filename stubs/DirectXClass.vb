@@ -48,7 +48,7 @@ Namespace Global.ns_DirectXClassess
                     Dim Box As Func(Of Single, Single, Single, Single, RectangleF) = Function(x, y, l, w) New RectangleF(P(x, y + w), New SizeF(l * Scale, w * Scale))
                     'An opening of width w centred at (x, y), drawn along the wall of zone z that it lies on
                     Dim Opening As Func(Of Zones, Single, Single, Single, RectangleF) = Function(z, x, y, w) _
-                        If(Math.Abs(x - z.X) <= 0.01 Or Math.Abs(x - z.X - z.Length) <= 0.01, Box(x - 0.1, y - w / 2, 0.2, w), Box(x - w / 2, y - 0.1, w, 0.2))
+                        If(z.z_OnXWall(x), Box(x - 0.1, y - w / 2, 0.2, w), Box(x - w / 2, y - 0.1, w, 0.2))
                     For Each z As Zones In Shown
                         For Each a As Areas In z.Areas
                             g.FillRectangle(Brushes.Gray, Box(a.X, a.Y, a.Length, a.Width))
