@@ -61,6 +61,7 @@ Partial Public Class frm_Main
         If Load_Data(SelectedCase.Options, txt_Input.Lines, True, SelectedCase.Options.Analysis.Iteration).LoadedOK1 Then
             Dim f As New frm_Run(txt_Input.Lines, SelectedCase.Options)
             f.ShowDialog()
+            f.Dispose()
             f = Nothing
             DirectX_.OnResetDevice(DirectX_.device, e) 'Resets zones
         End If
