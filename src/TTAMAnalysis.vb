@@ -21,8 +21,8 @@ Public Class TTAMAnalysis
     Public AllHRRs(-1) As HRRS
     Public AllVents(-1) As Vents
     Public AllExits(-1) As Exits
-    Public [Costs] As TenabilityCosts
-    Public [Tenability] As TenabilityData
+    Public Costs As TenabilityCosts
+    Public Tenability As TenabilityData
     ''' <summary>
     ''' Fixed seed 0 makes each new instance draw the same sequence of cell random values; excluded
     ''' from serialization.
